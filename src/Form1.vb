@@ -1,7 +1,7 @@
 Public Class Form1
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        Dim skey As New DongleControllerLib.SetupDongle
+        Dim skey As New DongleControllerLib.SetupDongleClass
         Dim key As Byte()
         Dim pubkey As Byte()
         key = skey.GenerateKey
