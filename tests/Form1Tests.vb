@@ -43,12 +43,7 @@ Public Class Form1Tests
         Assert.True(verifier.VerifyDonglePassword(PublicKey(), form.Controls("TextBox1").Text))
         Assert.False(verifier.VerifyDonglePassword(PublicKey(), "other"))
         Assert.False(verifier.VerifyDongle(PublicKey()))
-    End Sub
-
-    <Fact>
-    Public Sub SigningAgainReplacesTheSignature()
-        form.Controls("TextBox1").Text = "secret"
-        Click("Button4")
+        ' Signing again replaces the signature.
         Click("Button2")
         Assert.True(verifier.VerifyDongle(PublicKey()))
         Assert.False(verifier.VerifyDonglePassword(PublicKey(), "secret"))
