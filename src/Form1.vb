@@ -2,18 +2,17 @@ Public Class Form1
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim skey As New DongleControllerLib.SetupDongleClass
-        Dim key As Byte()
-        Dim pubkey As Byte()
-        key = skey.GenerateKey
-        ' GenerateKey's return value is saved as public.key and the PrivateKey property as
-        ' private.key. Signing reads private.key and verifying reads public.key, so both files
-        ' must come from the same run.
-        pubkey = skey.PrivateKey
+        Dim publicKey As Byte()
+        Dim privateKey As Byte()
+        publicKey = skey.GenerateKey
+        ' Signing reads private.key and verifying reads public.key, so both files must come
+        ' from the same run.
+        privateKey = skey.PrivateKey
         Dim fs2 As New IO.FileStream("public.key", IO.FileMode.Create)
-        fs2.Write(key, 0, key.Length)
+        fs2.Write(publicKey, 0, publicKey.Length)
         fs2.Close()
         Dim fs As New IO.FileStream("private.key", IO.FileMode.Create)
-        fs.Write(pubkey, 0, pubkey.Length)
+        fs.Write(privateKey, 0, privateKey.Length)
         fs.Close()
 
     End Sub
@@ -44,10 +43,8 @@ Public Class Form1
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Dim pk As Byte()
         Dim d As New DongleControllerLib.UseDongleClass
-        pk = read_file("public.key")
-        If (d.VerifyDongle(pk)) Then
+        If (d.VerifyDongle(read_file("public.key"))) Then
             MessageBox.Show("Validation successful")
         Else
             MessageBox.Show("Validation failed")
